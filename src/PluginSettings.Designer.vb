@@ -1,0 +1,3 @@
+<Global.Microsoft.VisualBasic.HideModuleName()>
+Module PluginSettings
+End Module
