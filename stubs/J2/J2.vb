@@ -79,7 +79,8 @@ Public Module J2ImportExport
 
     ''' <summary>
     ''' Reads the Worksheet SheetName of an XML Spreadsheet 2003 file into a DataTable, as
-    ''' ImportXLS2010 does: each Cell's Data as text, Row and Cell ss:Index leaving blanks before them.
+    ''' ImportXLS2010 does: each Cell's Data, a Number as Double, the rest as text; Row and Cell
+    ''' ss:Index leave blanks before them.
     ''' </summary>
     Public Function ImportExcelXML(FileName As String, SheetName As String, HDR As Boolean) As DataTable
         Dim ss As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
@@ -98,7 +99,8 @@ Public Module J2ImportExport
                 While cells.Count < CInt(If(xCell.Attribute(ss + "Index")?.Value, "0")) - 1
                     cells.Add(Nothing)
                 End While
-                cells.Add(CStr(xCell.Element(ss + "Data")))
+                Dim data = xCell.Element(ss + "Data")
+                cells.Add(If(CStr(data?.Attribute(ss + "Type")) = "Number", CObj(Xml.XmlConvert.ToDouble(data.Value)), CStr(data)))
             Next
             rows.Add(cells.ToArray())
         Next
