@@ -10,16 +10,17 @@ Public Class clsPluginSettings
     Public Property ExcelSheetNameToImport As String
     Public Property CostAdjustmentRatio As Decimal = 1D
 
+    Private Shared ReadOnly Serializer As New XmlSerializer(GetType(clsPluginSettings))
+
     Public Shared Function DeserializeFromXML(xml As String) As clsPluginSettings
         Using reader As New StringReader(xml)
-            Return CType(New XmlSerializer(GetType(clsPluginSettings)).Deserialize(reader), clsPluginSettings)
+            Return CType(Serializer.Deserialize(reader), clsPluginSettings)
         End Using
     End Function
 
     Public Function SerializeToXML() As String
         Using writer As New StringWriter()
-            Dim serializer As New XmlSerializer(GetType(clsPluginSettings))
-            serializer.Serialize(writer, Me)
+            Serializer.Serialize(writer, Me)
             Return writer.ToString()
         End Using
     End Function
