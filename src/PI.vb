@@ -166,7 +166,7 @@ Public Class PI
                                         )
 
                             'Adjust cost from file by dividing by Exchange rate and Cost Adjustment Ratio.
-                            Dim UnitCost As Double = CType(CDec(dr(5).ToString) / CDec(dr(3).ToString.Trim), Decimal) * Settings.CostAdjustmentRatio / frmExchRate
+                            Dim UnitCost As Double = CDec(dr(5).ToString) / CDec(dr(3).ToString.Trim) * Settings.CostAdjustmentRatio / frmExchRate
                             ' Column 3 both divides the cost in column 5 and multiplies column 4
                             ' into the quantity. E.g. column 5 = 120, column 3 = 12, ratio 1.5,
                             ' rate 2 gives price 7.5; column 4 = 2 gives qty 24, adding 180 to
