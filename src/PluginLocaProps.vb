@@ -1,7 +1,5 @@
 ''' <summary>
 ''' Show Settings.
-''' </summary>
-''' <summary>
 ''' Settings in a Tree View.
 ''' </summary>
 Public Class PluginLocaProps
